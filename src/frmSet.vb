@@ -172,7 +172,7 @@ Public Class frmSet
                 Return False
             ElseIf BackUp = "NONE" Then
                 ' If the backup says it was nonexistant, then erase the icon subkey.
-                My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).DeleteValue(Nothing)
+                My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).DeleteValue("")
                 ' The backup value is removed too, so the next SetIcon stores a fresh one.
                 My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).DeleteValue("SFI_Backup")
                 ' Cleanup empty keys on the icon path.
@@ -527,7 +527,7 @@ Public Class frmSet
         If String.IsNullOrEmpty(s) Then Exit Sub
 
         My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("ShellEx", True).OpenSubKey("IconHandler", True).SetValue("SFI_Backup", s, RegistryValueKind.String)
-        My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("ShellEx", True).OpenSubKey("IconHandler", True).DeleteValue(Nothing)
+        My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("ShellEx", True).OpenSubKey("IconHandler", True).DeleteValue("")
     End Sub
     ''' <summary>
     ''' Reverse of DisableIconHandler. It does nothing when there is no SFI_Backup value.
