@@ -585,7 +585,7 @@ Public Class frmSet
                 ' If it contains no values then delete it.
                 My.Computer.Registry.ClassesRoot.DeleteSubKey(Path)
             ElseIf My.Computer.Registry.ClassesRoot.OpenSubKey(Path).ValueCount = 1 AndAlso _
-                   String.IsNullOrEmpty(My.Computer.Registry.ClassesRoot.OpenSubKey(Path).GetValueNames()(0)) Then
+                   String.IsNullOrEmpty(My.Computer.Registry.ClassesRoot.OpenSubKey(Path).GetValueNames()(0)) AndAlso String.IsNullOrEmpty(CStr(My.Computer.Registry.ClassesRoot.OpenSubKey(Path).GetValue(""))) Then
                 ' If it contains only the Default value and the value is empty, then delete it.
                 My.Computer.Registry.ClassesRoot.DeleteSubKey(Path)
             End If
@@ -788,7 +788,7 @@ Public Class frmSet
                 End If
             Next
             If isOpenSame Then
-                If OpenString = "Disabled" Then
+                If lvIcons.SelectedItems.Item(0).SubItems(2).Text = "Disabled" Then
                     chkOpenWith.Checked = False
                     txtOpenWith.Text = Nothing
                 Else
@@ -812,7 +812,7 @@ Public Class frmSet
                 End If
             Next
             If isEditSame Then
-                If EditString = "Disabled" Then
+                If lvIcons.SelectedItems.Item(0).SubItems(3).Text = "Disabled" Then
                     chkEditWith.Checked = False
                     txtEditWith.Text = Nothing
                 Else

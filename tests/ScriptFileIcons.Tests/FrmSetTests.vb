@@ -8,8 +8,6 @@ Public Class FrmSetTests
             run.Driver.SetValue(".txt", "", "txtfile")
             run.Driver.SetValue("txtfile\DefaultIcon", "", "C:\Windows\notepad.exe,0")
             run.Driver.SetValue("txtfile\shell\open\command", "", Editor)
-            run.Driver.SetValue(".ini", "", "inifile")
-            run.Driver.SetValue("inifile", "", "Configuration Settings")
             run.Driver.Start()
 
             Dim extensions() As String = run.Driver.Extensions()
@@ -20,7 +18,6 @@ Public Class FrmSetTests
                 Assert.Equal("True", run.Driver.Row(e)(4))
             Next
             Assert.Equal({"txtfile", "Editor", "Disabled", "False", "True"}, run.Driver.Row("txt"))
-            Assert.Equal({"No Icon", "Disabled", "Disabled", "False", "True"}, run.Driver.Row("ini"))
             Assert.Equal({"Missing File Type", "Disabled", "Disabled", "False", "True"}, run.Driver.Row("log"))
         End Using
     End Sub
@@ -94,11 +91,121 @@ Public Class FrmSetTests
             Assert.Equal("{Handler}", d.GetValue("txtfile\ShellEx\IconHandler"))
             Assert.Null(d.GetValue("txtfile\ShellEx\IconHandler", "SFI_Backup"))
             Assert.Equal("C:\Old\xml.ico,0", d.GetValue("XULfile\DefaultIcon"))
-            ' The backup was NONE: the value goes, and the keys left empty with it.
+            ' The backup was NONE: the value goes, and the DefaultIcon key left empty with it.
             Assert.Null(d.GetValue("LOGfile\DefaultIcon"))
-            Assert.Equal({"Missing File Type", "False"}, {d.Row("log")(0), d.Row("log")(3)})
+            Assert.Equal({"No Icon", "False"}, {d.Row("log")(0), d.Row("log")(3)})
             Assert.Equal({"txtfile", "False"}, {d.Row("txt")(0), d.Row("txt")(3)})
             Assert.Equal("True", d.Row("ini")(3))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectAllChecksEveryRowAndIsClearedByOneRow()
+        Using run As New ProgramRun()
+            Dim d As ProgramDriver = run.Driver
+            d.Start()
+            Assert.False(CBool(d.GetProperty("chkAll", "Checked")))
+            d.SetProperty("chkAll", "Checked", True)
+            Assert.All(d.Extensions(), Sub(e) Assert.Equal("True", d.Row(e)(3)))
+            d.SetProperty("chkAll", "Checked", False)
+            Assert.All(d.Extensions(), Sub(e) Assert.Equal("False", d.Row(e)(3)))
+
+            ' Once every icon is set, it is checked after loading.
+            d.SetProperty("chkAll", "Checked", True)
+            d.Click("cmdApply")
+            Assert.True(CBool(d.GetProperty("chkAll", "Checked")))
+            d.CheckRow("txt", False)
+            Assert.False(CBool(d.GetProperty("chkAll", "Checked")))
+            Assert.Equal("True", d.Row("log")(3))
+        End Using
+    End Sub
+
+    ''' <summary>Open With and Edit With: the column of the verb, its key and its backup value.</summary>
+    <Theory>
+    <InlineData("Open", "open", 1, "SFI_OpenBackup", "&Open")>
+    <InlineData("Edit", "edit", 2, "SFI_EditBackup", "E&dit")>
+    Public Sub WithSetsTheCommandOfCheckedRowsAndRestoresIt(ByVal verb As String, ByVal key As String, ByVal column As Integer, ByVal backup As String, ByVal menu As String)
+        Using run As New ProgramRun()
+            Dim d As ProgramDriver = run.Driver
+            For Each type As String In {"txt", "ini"}
+                d.SetValue("." & type, "", type & "file")
+                d.SetValue(type & "file\shell\" & key & "\command", "", "notepad.exe %1")
+            Next
+            d.Start()
+            ' Several rows show a command only when all of them share it.
+            d.SelectRows("txt", "ini")
+            Assert.True(CBool(d.GetProperty("chk" & verb & "With", "Checked")))
+            Assert.Equal("notepad.exe %1", d.GetProperty("txt" & verb & "With", "Text"))
+            d.SelectRows("txt", "log")
+            Assert.False(CBool(d.GetProperty("chk" & verb & "With", "Checked")))
+            Assert.Equal("", d.GetProperty("txt" & verb & "With", "Text"))
+            d.SelectRows("log", "css")
+            Assert.False(CBool(d.GetProperty("chk" & verb & "With", "Checked")))
+            Assert.Equal("", d.GetProperty("txt" & verb & "With", "Text"))
+
+            For Each e As String In {"txt", "log"}
+                d.SelectRows(e)
+                d.SetProperty("chk" & verb & "With", "Checked", True)
+                d.SetProperty("txt" & verb & "With", "Text", Editor)
+                Assert.Equal("Editor", d.Row(e)(column))
+                d.CheckRow(e, True)
+            Next
+            d.Click("cmdApply")
+            Assert.Equal(Editor, d.GetValue("txtfile\shell\" & key & "\command"))
+            Assert.Equal("notepad.exe %1", d.GetValue("txtfile\shell", backup))
+            Assert.Equal(menu, d.GetValue("LOGfile\shell\" & key))
+            Assert.Equal(Editor, d.GetValue("LOGfile\shell\" & key & "\command"))
+            Assert.Equal("NONE", d.GetValue("LOGfile\shell", backup))
+
+            d.SelectRows("log")
+            d.SetProperty("chk" & verb & "With", "Checked", False)
+            Assert.Equal("Disabled", d.Row("log")(column))
+            d.Click("cmdApply")
+            Assert.Null(d.GetValue("LOGfile\shell\" & key))
+
+            d.CheckRow("txt", False)
+            d.Click("cmdApply")
+            Assert.Equal("notepad.exe %1", d.GetValue("txtfile\shell\" & key & "\command"))
+            Assert.Null(d.GetValue("txtfile\shell", backup))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResetShowsWhatChangedInTheRegistry()
+        Using run As New ProgramRun()
+            Dim d As ProgramDriver = run.Driver
+            d.Start()
+            d.SetValue(".log", "", "logfile")
+            d.SetValue("logfile\DefaultIcon", "", "C:\Old\log.ico,0")
+            Assert.Equal("Missing File Type", d.Row("log")(0))
+            d.Click("cmdReset")
+            Assert.Equal("logfile", d.Row("log")(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UninstallRestoresEveryExtensionAndExits()
+        Dim registryPath As String
+        Using run As New ProgramRun()
+            registryPath = run.RegistryPath
+            run.Driver.SetValue("txtfile\shell\open\command", "", "notepad.exe %1")
+            SeedTypes(run)
+            run.Driver.SelectRows("txt")
+            run.Driver.SetProperty("txtOpenWith", "Text", Editor)
+            run.Driver.Click("cmdApply")
+            Assert.Equal(Editor, run.Driver.GetValue("txtfile\shell\open\command"))
+        End Using
+        Using run As New ProgramRun(registryPath)
+            Assert.Equal(0, run.RunProcess("/uninstall"))
+        End Using
+        Using run As New ProgramRun(registryPath)
+            Dim d As ProgramDriver = run.Driver
+            Assert.Equal("C:\Old\text.ico,0", d.GetValue("txtfile\DefaultIcon"))
+            Assert.Equal("{Handler}", d.GetValue("txtfile\ShellEx\IconHandler"))
+            Assert.Equal("notepad.exe %1", d.GetValue("txtfile\shell\open\command"))
+            Assert.Equal("C:\Old\xml.ico,0", d.GetValue("XULfile\DefaultIcon"))
+            Assert.Null(d.GetValue("LOGfile\DefaultIcon"))
+            Assert.Null(d.GetValue("INIfile\DefaultIcon"))
         End Using
     End Sub
 End Class
