@@ -208,4 +208,66 @@ Public Class FrmSetTests
             Assert.Null(d.GetValue("INIfile\DefaultIcon"))
         End Using
     End Sub
+
+    ''' <summary>A row is checked only when its type names the extension and its icon is this program's, with a backup.</summary>
+    <Fact>
+    Public Sub RowsAreCheckedOnlyWhereTheIconIsSet()
+        Using run As New ProgramRun()
+            Dim d As ProgramDriver = run.Driver
+            For Each e As String In {"bat", "css", "dtd", "err"}
+                d.SetValue("." & e, "", e & "file")
+            Next
+            d.SetValue(".cmd", "", "batfile")
+            d.SetValue("batfile\DefaultIcon", "", ProgramRun.Exe & ",1")
+            d.SetValue("batfile\DefaultIcon", "SFI_Backup", "NONE")
+            d.SetValue("cssfile\DefaultIcon", "", ProgramRun.Exe & ",4")
+            d.SetValue("dtdfile\DefaultIcon", "", ProgramRun.Exe & ",5")
+            d.SetValue("dtdfile\DefaultIcon", "SFI_Backup", "")
+            d.SetValue("errfile\DefaultIcon", "", "C:\Old\err.ico,0")
+            d.SetValue("errfile\DefaultIcon", "SFI_Backup", "NONE")
+            d.Start()
+            Assert.Equal("True", d.Row("bat")(3))
+            For Each e As String In {"cmd", "css", "dtd", "err"}
+                Assert.Equal("False", d.Row(e)(3))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RegistryColumnShowsWhereTheIconLookupStops()
+        Using run As New ProgramRun()
+            Dim d As ProgramDriver = run.Driver
+            d.SetValue(".ini", "", "")
+            d.SetValue(".css", "", "cssfile")
+            d.SetValue(".js", "", "jsfile")
+            d.SetValue("jsfile", "", "JavaScript File")
+            d.SetValue(".json", "", "jsonfile")
+            d.SetValue("jsonfile\DefaultIcon", "", "")
+            d.Start()
+            Assert.Equal("No Handler", d.Row("ini")(0))
+            Assert.Equal("Missing Handler", d.Row("css")(0))
+            Assert.Equal("No Icon", d.Row("js")(0))
+            Assert.Equal("Missing Icon", d.Row("json")(0))
+        End Using
+    End Sub
+
+    ''' <summary>The program of a command is its first argument's file name, in proper case; no command is Disabled.</summary>
+    <Fact>
+    Public Sub OpenWithColumnShowsTheProgramOfTheCommand()
+        Using run As New ProgramRun()
+            Dim d As ProgramDriver = run.Driver
+            For Each e As String In {"bat", "cgi", "css", "dtd"}
+                d.SetValue("." & e, "", e & "file")
+            Next
+            d.SetValue("batfile\shell\open\command", "", "C:\Windows\NOTEPAD.EXE %1")
+            d.SetValue("cgifile\shell\open\command", "", "")
+            d.SetValue("cssfile\shell\open", "", "&Open")
+            d.SetValue("dtdfile", "", "XML Document Type Definition File")
+            d.Start()
+            Assert.Equal("Notepad", d.Row("bat")(1))
+            For Each e As String In {"cgi", "css", "dtd"}
+                Assert.Equal("Disabled", d.Row(e)(1))
+            Next
+        End Using
+    End Sub
 End Class
