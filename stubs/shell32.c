@@ -26,7 +26,6 @@ struct pe {
     size_t size;
     size_t sections, nsections;
     size_t rsrc; /* file offset of the resource directory */
-    unsigned rsrc_rva;
 };
 
 static size_t rva_to_offset(const struct pe *pe, unsigned rva)
@@ -65,9 +64,9 @@ static int pe_open(struct pe *pe, const char *file)
     size_t dirs = opt + (magic == 0x20b ? 112 : 96);
     unsigned ndirs = rd32(pe->data + opt + (magic == 0x20b ? 108 : 92));
     if (ndirs < 3 || dirs + 24 > pe->size) return 0;
-    pe->rsrc_rva = rd32(pe->data + dirs + 16);
-    if (!pe->rsrc_rva) return 0;
-    pe->rsrc = rva_to_offset(pe, pe->rsrc_rva);
+    unsigned rsrc_rva = rd32(pe->data + dirs + 16);
+    if (!rsrc_rva) return 0;
+    pe->rsrc = rva_to_offset(pe, rsrc_rva);
     return pe->rsrc != 0 && pe->rsrc + 16 <= pe->size;
 }
 
