@@ -130,6 +130,8 @@ Public Class frmSet
 
         ElseIf s = "Missing Icon" Then
 
+        ElseIf My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValueNames.Contains("SFI_Backup") Then
+            ' A backup recorded earlier, such as on a type that several extensions share, is kept.
         Else
             ' We've got a proper icon to back up (whether set or not).
             My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).SetValue("SFI_Backup", My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValue(Nothing), RegistryValueKind.String)

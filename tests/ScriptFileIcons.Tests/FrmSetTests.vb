@@ -23,7 +23,7 @@ Public Class FrmSetTests
     End Sub
 
     ''' <summary>The types of the Apply and restore tests: log has none, txt an icon and an icon handler, xul a shared one.</summary>
-    Private Shared Sub SeedTypes(ByVal run As ProgramRun)
+    Private Shared Sub SeedTypes(ByVal run As ProgramRun, ByVal ParamArray more() As String)
         run.Driver.SetValue(".txt", "", "txtfile")
         run.Driver.SetValue("txtfile\DefaultIcon", "", "C:\Old\text.ico,0")
         run.Driver.SetValue("txtfile\ShellEx\IconHandler", "", "{Handler}")
@@ -35,7 +35,7 @@ Public Class FrmSetTests
         run.Driver.SetValue(".ini", "", "")
         run.Driver.SetValue(".css", "", "CSSfile")
         run.Driver.Start()
-        For Each e As String In {"log", "txt", "xul", "ini", "css"}
+        For Each e As String In {"log", "txt", "xul", "ini", "css"}.Concat(more)
             run.Driver.CheckRow(e, True)
         Next
         run.Driver.Click("cmdApply")
@@ -80,9 +80,10 @@ Public Class FrmSetTests
     <Fact>
     Public Sub ApplyRestoresUncheckedRowsFromTheirBackups()
         Using run As New ProgramRun()
-            SeedTypes(run)
+            ' xml is set before xul splits off from the type they share.
+            SeedTypes(run, "xml")
             Dim d As ProgramDriver = run.Driver
-            For Each e As String In {"log", "txt", "xul"}
+            For Each e As String In {"log", "txt", "xul", "xml"}
                 d.CheckRow(e, False)
             Next
             d.Click("cmdApply")
@@ -91,6 +92,7 @@ Public Class FrmSetTests
             Assert.Equal("{Handler}", d.GetValue("txtfile\ShellEx\IconHandler"))
             Assert.Null(d.GetValue("txtfile\ShellEx\IconHandler", "SFI_Backup"))
             Assert.Equal("C:\Old\xml.ico,0", d.GetValue("XULfile\DefaultIcon"))
+            Assert.Equal("C:\Old\xml.ico,0", d.GetValue("xmlfile\DefaultIcon"))
             ' The backup was NONE: the value goes, and the DefaultIcon key left empty with it.
             Assert.Null(d.GetValue("LOGfile\DefaultIcon"))
             Assert.Equal({"No Icon", "False"}, {d.Row("log")(0), d.Row("log")(3)})
