@@ -452,8 +452,8 @@ Public Class frmSet
         End If
     End Function
     ''' <summary>
-    ''' Returns True if either verb was restored. A verb is restored only while its command key
-    ''' still exists and its backup value is present.
+    ''' Returns True if either verb was restored. A verb is restored whenever its backup value is
+    ''' present, and the backup is then removed.
     ''' </summary>
     Private Function RestoreOpenEdit(ByVal Extension As String) As Boolean
         If My.Computer.Registry.ClassesRoot.OpenSubKey("." & Extension) Is Nothing Then Return False
@@ -466,6 +466,8 @@ Public Class frmSet
         If My.Computer.Registry.ClassesRoot.OpenSubKey(v) Is Nothing Then Return False
         If My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell") Is Nothing Then Return False
         Dim Restored As Boolean = False
+        ' A verb that Apply disabled was deleted, so its keys are made again for the backup.
+        If My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell").GetValueNames.Contains("SFI_OpenBackup") Then My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).CreateSubKey("open").CreateSubKey("command")
         If Not My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell").OpenSubKey("open") Is Nothing Then
             ' The open key exists.
             If Not My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell").OpenSubKey("open").OpenSubKey("command") Is Nothing Then
@@ -480,13 +482,15 @@ Public Class frmSet
                     Else
                         ' Reset the value to the backup.
                         My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).OpenSubKey("open", True).OpenSubKey("command", True).SetValue(Nothing, s)
-                        ' Delete the backup.
-                        My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).DeleteValue("SFI_OpenBackup")
                     End If
+                    ' Delete the backup.
+                    My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).DeleteValue("SFI_OpenBackup")
                     Restored = True
                 End If
             End If
         End If
+        ' A verb that Apply disabled was deleted, so its keys are made again for the backup.
+        If My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell").GetValueNames.Contains("SFI_EditBackup") Then My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).CreateSubKey("edit").CreateSubKey("command")
         If Not My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell").OpenSubKey("edit") Is Nothing Then
             ' The edit key exists.
             If Not My.Computer.Registry.ClassesRoot.OpenSubKey(v).OpenSubKey("shell").OpenSubKey("edit").OpenSubKey("command") Is Nothing Then
@@ -499,9 +503,9 @@ Public Class frmSet
                     Else
                         ' Reset the value to the backup.
                         My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).OpenSubKey("edit", True).OpenSubKey("command", True).SetValue(Nothing, s)
-                        ' Delete the backup.
-                        My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).DeleteValue("SFI_EditBackup")
                     End If
+                    ' Delete the backup.
+                    My.Computer.Registry.ClassesRoot.OpenSubKey(v, True).OpenSubKey("shell", True).DeleteValue("SFI_EditBackup")
                     Restored = True
                 End If
             End If

@@ -159,16 +159,29 @@ Public Class FrmSetTests
             Assert.Equal(Editor, d.GetValue("LOGfile\shell\" & key & "\command"))
             Assert.Equal("NONE", d.GetValue("LOGfile\shell", backup))
 
-            d.SelectRows("log")
-            d.SetProperty("chk" & verb & "With", "Checked", False)
-            Assert.Equal("Disabled", d.Row("log")(column))
+            For Each e As String In {"log", "ini"}
+                d.SelectRows(e)
+                d.SetProperty("chk" & verb & "With", "Checked", False)
+                Assert.Equal("Disabled", d.Row(e)(column))
+                d.CheckRow(e, True)
+            Next
             d.Click("cmdApply")
             Assert.Null(d.GetValue("LOGfile\shell\" & key))
+            Assert.Null(d.GetValue("inifile\shell\" & key))
 
-            d.CheckRow("txt", False)
+            ' A verb that Apply disabled comes back too.
+            For Each e As String In {"txt", "log", "ini"}
+                d.CheckRow(e, False)
+            Next
             d.Click("cmdApply")
-            Assert.Equal("notepad.exe %1", d.GetValue("txtfile\shell\" & key & "\command"))
-            Assert.Null(d.GetValue("txtfile\shell", backup))
+            For Each type As String In {"txt", "ini"}
+                Assert.Equal("notepad.exe %1", d.GetValue(type & "file\shell\" & key & "\command"))
+                Assert.Null(d.GetValue(type & "file\shell", backup))
+            Next
+            ' The NONE backup is used up, so a verb that another program adds later stays.
+            d.SetValue("LOGfile\shell\" & key & "\command", "", "other.exe %1")
+            d.Click("cmdApply")
+            Assert.Equal("other.exe %1", d.GetValue("LOGfile\shell\" & key & "\command"))
         End Using
     End Sub
 
