@@ -134,7 +134,7 @@ Public Class frmSet
             ' A backup recorded earlier, such as on a type that several extensions share, is kept.
         Else
             ' We've got a proper icon to back up (whether set or not).
-            My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).SetValue("SFI_Backup", My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValue(Nothing), RegistryValueKind.String)
+            My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).SetValue("SFI_Backup", My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValue(Nothing, Nothing, RegistryValueOptions.DoNotExpandEnvironmentNames), My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValueKind(""))
         End If
     End Sub
     ''' <summary>
@@ -169,7 +169,7 @@ Public Class frmSet
                 ' The Icon Backup value could not be found. It cannot be reset.
                 Return False
             End If
-            Dim BackUp As String = CStr(My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValue("SFI_Backup"))
+            Dim BackUp As String = CStr(My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValue("SFI_Backup", Nothing, RegistryValueOptions.DoNotExpandEnvironmentNames))
             If String.IsNullOrEmpty(BackUp) Then
                 Return False
             ElseIf BackUp = "NONE" Then
@@ -183,7 +183,7 @@ Public Class frmSet
                 Return (Not IsIconSet(Extension))
             Else
                 ' Set the key to the backed up value.
-                My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).SetValue(Nothing, BackUp, RegistryValueKind.String)
+                My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).SetValue(Nothing, BackUp, My.Computer.Registry.ClassesRoot.OpenSubKey(s).GetValueKind("SFI_Backup"))
                 My.Computer.Registry.ClassesRoot.OpenSubKey(s, True).DeleteValue("SFI_Backup")
                 ' Return whether the restoration was successful.
                 Return (Not IsIconSet(Extension))
@@ -601,7 +601,7 @@ Public Class frmSet
 
     ''' <summary>
     ''' An icon counts as set by this program only when all of these hold: the type path contains
-    ''' the extension, an SFI_Backup value exists and is not empty, and the icon value contains this
+    ''' the extension, an SFI_Backup value exists and is not empty, and the icon value's index is this
     ''' extension's group number.
     ''' </summary>
     Private Function IsIconSet(ByVal Extension As String) As Boolean
@@ -629,7 +629,7 @@ Public Class frmSet
                 Dim OldIcoPath As String = CStr(My.Computer.Registry.ClassesRoot.OpenSubKey(IcoPath).GetValue("SFI_Backup"))
                 If String.IsNullOrEmpty(OldIcoPath) Then
                     Return False
-                ElseIf Not My.Computer.Registry.ClassesRoot.OpenSubKey(IcoPath).GetValue(Nothing).Contains(IconNumber(Extension)) Then
+                ElseIf Not My.Computer.Registry.ClassesRoot.OpenSubKey(IcoPath).GetValue(Nothing).EndsWith("," & IconNumber(Extension)) Then
                     ' The icon path has no icon set.
                     Return False
                 Else
