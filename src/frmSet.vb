@@ -1189,7 +1189,8 @@ Public Class frmSet
             End If
         End If
 
-        If Not String.IsNullOrEmpty(b) Then
+        ' A shared type whose key is missing has nothing to copy.
+        If Not String.IsNullOrEmpty(b) AndAlso Not My.Computer.Registry.ClassesRoot.OpenSubKey(b) Is Nothing Then
             Dim oldKey As RegistryKey = My.Computer.Registry.ClassesRoot.OpenSubKey(b)
             Dim newKey As RegistryKey = My.Computer.Registry.ClassesRoot.CreateSubKey(v)
             CopyRegData(oldKey, newKey)

@@ -44,7 +44,8 @@ Public Class FrmSetTests
     <Fact>
     Public Sub ApplySetsTheIconOfCheckedRowsAndKeepsTheFirstBackup()
         Using run As New ProgramRun()
-            SeedTypes(run)
+            run.Driver.SetValue(".ps1", "", "Microsoft.PowerShellScript.1")
+            SeedTypes(run, "ps1")
             Dim d As ProgramDriver = run.Driver
             Assert.Equal("LOGfile", d.GetValue(".log"))
             Assert.Equal("Log File", d.GetValue("LOGfile"))
@@ -66,6 +67,8 @@ Public Class FrmSetTests
             Assert.Equal(ProgramRun.Exe & ",12", d.GetValue("INIfile\DefaultIcon"))
             Assert.Equal("Cascading Style Sheet Document", d.GetValue("CSSfile"))
             Assert.Equal(ProgramRun.Exe & ",4", d.GetValue("CSSfile\DefaultIcon"))
+            ' A missing type of another name is not copied: the extension gets a new one.
+            Assert.Equal(ProgramRun.Exe & ",23", d.GetValue("PS1file\DefaultIcon"))
             For Each e As String In {"log", "txt", "xul", "ini", "css"}
                 Assert.Equal("True", d.Row(e)(3))
             Next
