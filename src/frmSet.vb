@@ -1078,12 +1078,12 @@ Public Class frmSet
     ''' Blank input gives "Disabled". Otherwise the first argument is unquoted and reduced to a
     ''' proper-case file name. Example: "C:\Windows\notepad.exe" "%1" gives "Notepad".
     ''' </summary>
-    Private Function GetEXENameFromCommand(ByVal CommandLine As Object) As String
-        If String.IsNullOrWhiteSpace(CType(CommandLine, String)) Then
+    Private Function GetEXENameFromCommand(ByVal CommandLine As String) As String
+        If String.IsNullOrWhiteSpace(CommandLine) Then
             Return "Disabled"
         End If
-        Dim lpCmdLine() As String = CommandLineToArgs(CType(CommandLine, String))
-        Dim f As String = lpCmdLine(0)
+        Dim args() As String = CommandLineToArgs(CommandLine)
+        Dim f As String = args(0)
         While f.StartsWith("""")
             f = f.Substring(1)
         End While
@@ -1107,7 +1107,7 @@ Public Class frmSet
         Dim argc As Integer
         Dim argv As IntPtr = CommandLineToArgvW(commandLine, argc)
         If argv = IntPtr.Zero Then
-            Return New Object() {}
+            Return New String() {}
         End If
         Try
             Dim args(argc - 1) As String
@@ -1130,14 +1130,12 @@ Public Class frmSet
     Private Function LoadIcon(ByVal IconName As String) As Icon
         Dim iconnum As Integer = IconNumber(IconName)
         Dim iconarrL(0) As IntPtr
-        iconarrL(0) = CType(Nothing, IntPtr)
         Dim iconarrS(0) As IntPtr
-        iconarrS(0) = CType(Nothing, IntPtr)
-        Dim num As Integer = CType(ExtractIconEx(Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName) + ".exe", iconnum, iconarrL, iconarrS, 1), Integer)
+        Dim num As Integer = ExtractIconEx(Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName) + ".exe", iconnum, iconarrL, iconarrS, 1)
         If num = 0 Then
             Return Nothing
         End If
-        If iconarrS(0).Equals(IntPtr.Zero) = True Then
+        If iconarrS(0) = IntPtr.Zero Then
             Return Nothing
         End If
         ' Icon.FromHandle does not own the handle. Clone gives the image list a separate copy.
