@@ -26,7 +26,7 @@ Public Class frmSet
     Private Declare Sub SHChangeNotify Lib "shell32.dll" (ByVal wEventId As Integer, ByVal uFlags As Integer, ByVal dwItem1 As IntPtr, ByVal dwItem2 As IntPtr)
     Private Sub InitIconList()
         ' Row i holds the extensions that share one icon. It must stay in the same order as
-        ' ExtList and as the icon resources in this program's exe, which are read at index i + 1.
+        ' DescrList and as the icon resources in this program's exe, which are read at index i + 1.
         ReDim IcoList(34)
         IcoList(0) = {"bat", "cmd"}
         IcoList(1) = {"cgi"}
@@ -68,7 +68,7 @@ Public Class frmSet
     ''' One description per IcoList row, in the same order. FileDescr reads it at IconNumber - 1, so
     ''' both arrays must keep 35 entries.
     ''' </summary>
-    Private ReadOnly ExtList() As String = {"Windows Shell Batch Processing Script", "Common Gateway Interface Script",
+    Private ReadOnly DescrList() As String = {"Windows Shell Batch Processing Script", "Common Gateway Interface Script",
                                             "Configuration File", "Cascading Style Sheet Document",
                                             "XML Document Type Definition File", "Standard Error Stream File",
                                             "Apache Hypertext Access File", "Hypertext Markup Document",
@@ -104,7 +104,7 @@ Public Class frmSet
     Private Function FileDescr(ByVal IcoID As String) As String
         ' The extension must be in IcoList. An unknown one gives -1 - 1 = -2 and the array access
         ' throws.
-        Return ExtList(IconNumber(IcoID) - 1)
+        Return DescrList(IconNumber(IcoID) - 1)
     End Function
 #End Region
 
