@@ -9,11 +9,8 @@ Public Class frmSet
 
     Private IsSelecting As Boolean = False
 
-    ''' <summary>
-    ''' These are declared Long but passed to Integer parameters. Both values fit in 32 bits.
-    ''' </summary>
-    Private Const SHCNE_ASSOCCHANGED As Long = &H8000000
-    Private Const SHCNF_IDLIST As Long = 0
+    Private Const SHCNE_ASSOCCHANGED As Integer = &H8000000
+    Private Const SHCNF_IDLIST As Integer = 0
 
 #Region "Icons & File Types"
     <DllImport("shell32.dll", CharSet:=CharSet.Auto)>
